@@ -321,7 +321,7 @@ Friend Class main
 
 	End Function
 
-	Private Function readFromEEPROMSpi(ByRef handle As Integer, ByVal data() As Byte, ByVal addr As Integer) As Integer
+	Friend Function readFromEEPROMSpi(ByRef handle As Integer, ByVal data() As Byte, ByVal addr As Integer) As Integer
 		Dim writeBuf(9) As Byte
 		Dim readBuf(9) As Byte
 		Dim i As Integer = 0
@@ -346,6 +346,10 @@ Friend Class main
 		writeBuf(7) = 0
 
 		SPIWrite(handle, writeBuf, 9, readBuf)
+		data(0) = readBuf(6)
+		data(1) = readBuf(5)
+		data(2) = readBuf(4)
+		data(3) = readBuf(3)
 
 		' This waits, with no limit, until both MTP_PROGRAM_DONE and MTP_ENABLE read back as set.
 		Do
@@ -361,7 +365,7 @@ Friend Class main
 
 	End Function
 
-	Private Function writeToEEPROMSpi(ByRef handle As Integer, ByVal data() As Byte, ByVal addr As Integer) As Integer
+	Friend Function writeToEEPROMSpi(ByRef handle As Integer, ByVal data() As Byte, ByVal addr As Integer) As Integer
 		Dim writeBuf(7) As Byte
 		Dim readBuf(7) As Byte
 		Dim i As Integer = 0

@@ -43,6 +43,15 @@ Public Class FormTests
 		form.RichTextBox1.Select(form.RichTextBox1.TextLength, 0)
 	End Function
 
+	' Whether the stand-in MCU behind UART_PORT (stubs/uart/run.sh) printed the line, within 5 s.
+	Private Function McuSaid(ByVal line As String) As Boolean
+		For i As Integer = 1 To 50
+			If File.ReadAllText(Environment.GetEnvironmentVariable("UART_MCU_LOG")).Contains(line) Then Return True
+			Threading.Thread.Sleep(100)
+		Next
+		Return False
+	End Function
+
 	<Fact>
 	Public Sub StartShowsPortsTypeAndVersion()
 		Dim ports() As String = SerialPort.GetPortNames()
@@ -112,6 +121,25 @@ Public Class FormTests
 		Assert.True(IsRed("Error!! File size larger than 32k byte"))
 		form.ProgramButton.PerformClick()
 		Assert.True(IsRed("Please choose a valid bin file"))
+	End Sub
+
+	<Fact>
+	Public Sub UartMtpWriteIsProgrammed()
+		form.ComPortTextBox.Text = Environment.GetEnvironmentVariable("UART_PORT")
+		ChooseFile(5000)
+		form.ProgramButton.PerformClick()
+		Assert.Contains("Program Done", form.RichTextBox1.Text)
+		Assert.True(McuSaid("MTP write: image 5000 bytes, start address 0, answer 92"))
+	End Sub
+
+	<Fact>
+	Public Sub UartIsdModeDownloads()
+		form.TypeComboBox.SelectedIndex = 1
+		form.ComPortTextBox.Text = Environment.GetEnvironmentVariable("UART_PORT")
+		ChooseFile(3000)
+		form.ProgramButton.PerformClick()
+		Assert.Contains("Download Completed !", form.RichTextBox1.Text)
+		Assert.True(McuSaid("ISD mode: image 3000 bytes, no answer"))
 	End Sub
 
 	<Fact>

@@ -294,10 +294,10 @@ Friend Class main
 		writeBuf1(2) = 0
 		writeBuf1(3) = 0
 		writeToEEPROMSpi(handle, writeBuf1, 3)
-		RichTextBox1.AppendText("checksum : " & (((dont_care And &HFF) Xor &HFF) + 1) & vbCrLf)
+		RichTextBox1.AppendText("checksum : " & ((((dont_care And &HFF) Xor &HFF) + 1) And &HFF) & vbCrLf)
 		' This is the two's complement of the byte sum's low byte, so (sum + checksum) And &HFF =
 		' 0. For example, a low byte of 0x34 gives 0xCB + 1 = 0xCC. When the low byte is 0 the
-		' value before masking is 256, which the log line prints, while the stored byte is 0.
+		' value before masking is 256, so the log line and the stored byte are both masked to 0.
 		writeBuf1(0) = (((dont_care And &HFFS) Xor &HFFS) + 1) And &HFF
 		writeBuf1(1) = 0
 		writeBuf1(2) = 0
@@ -431,14 +431,13 @@ Friend Class main
 		Using binReader As BinaryReader = New BinaryReader(File.Open(filename, FileMode.Open))
 			Dim pos As Integer = 0
 			Dim length As Integer = CType(binReader.BaseStream.Length, Integer)
-			timeLen = CType(length, Short)
 			data = binReader.ReadBytes(length)
 
 		End Using
-		' Pads the image with zeros to gFileSize * 4 bytes, which is the length writeToMTPSpi
-		' consumes when dwsize = gFileSize. For gFileSize 8192 that is 32768 bytes and 8192 dword
-		' writes. Bytes past that length are dropped.
-		ReDim Preserve data(gFileSize * 4 - 1)
+		' Pads the image with zeros to gFileSize bytes, which is the length writeToMTPSpi consumes
+		' when dwsize = gFileSize / 4. For gFileSize 8192 that is 2048 dword writes. Bytes past
+		' that length are dropped.
+		ReDim Preserve data(gFileSize - 1)
 
 		val = TotalPhase.CheetahApi.ch_open(cheetahPort2)
 		If val <= 0 Then
@@ -463,7 +462,7 @@ Friend Class main
 		bitrate = TotalPhase.CheetahApi.ch_spi_bitrate(val, CType(bitrate, Integer))
 		Console.WriteLine("Bitrate set to " & bitrate & " kHz")
 
-		result = writeToMTPSpi(val, data, gFileSize, addr)
+		result = writeToMTPSpi(val, data, gFileSize \ 4, addr)
 
 		' Power is removed and the adapter closed before result is checked, so the device is
 		' released on both outcomes.

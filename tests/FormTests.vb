@@ -29,7 +29,7 @@ Public Class FormTests
 		Dim path As String = System.IO.Path.GetTempFileName()
 		Dim data(length - 1) As Byte
 		For i As Integer = 0 To length - 1
-			data(i) = CByte(i Mod 251)
+			data(i) = CByte(i Mod 256)
 		Next
 		File.WriteAllBytes(path, data)
 		form.OpenFileDialog1.FileName = path
@@ -140,6 +140,38 @@ Public Class FormTests
 		form.ProgramButton.PerformClick()
 		Assert.Contains("Download Completed !", form.RichTextBox1.Text)
 		Assert.True(McuSaid("ISD mode: image 3000 bytes, no answer"))
+	End Sub
+
+	' Bytes i Mod 256: 5000 of them sum to 92 modulo 256, 32768 of them to 0.
+	<Fact>
+	Public Sub SpiWritesImageAndEepromHeader()
+		form.TypeComboBox.SelectedIndex = 2
+		ChooseFile(5000)
+		form.ProgramButton.PerformClick()
+		Dim sent As String = output.ToString()
+		Assert.Contains("Write completed !", form.RichTextBox1.Text)
+		Assert.Equal(2048 + 1 + 4, sent.Split(New String() {"SPI ss=1: 0D "}, StringSplitOptions.None).Length - 1)
+		Assert.Contains("SPI ss=1: 0D 00 00 03 02 01 00", sent)
+		Assert.Contains("SPI ss=1: 0D 01 23 8F 8E 8D 8C", sent)
+		Assert.Contains("SPI ss=1: 0D 07 FF 00 00 00 00", sent)
+		Assert.Contains("SPI ss=1: 0D 00 02 00 00 00 00", sent)
+		Assert.Contains("SPI ss=1: 0D 00 03 00 00 08 00", sent)
+		Assert.Contains("SPI ss=1: 0D 00 04 00 00 00 A4", sent)
+		Assert.Contains("SPI ss=1: 0D 00 05 A5 A5 5A 5A", sent)
+		Assert.Contains("size in DWord : 2048" & vbCrLf & "checksum : 164", form.RichTextBox1.Text)
+	End Sub
+
+	<Fact>
+	Public Sub SpiWritesFull32kImageAndRefusesWithoutAdapter()
+		form.TypeComboBox.SelectedIndex = 2
+		ChooseFile(32768)
+		form.ProgramButton.PerformClick()
+		Assert.Contains("size in DWord : 8192" & vbCrLf & "checksum : 0" & vbCrLf & "Write completed !", form.RichTextBox1.Text)
+		Assert.Contains("SPI ss=1: 0D 1F FF FF FE FD FC", output.ToString())
+
+		Environment.SetEnvironmentVariable("CHEETAH_DEVICES", Nothing)
+		form.ProgramButton.PerformClick()
+		Assert.True(IsRed("Unable to open Cheetah on port 0"))
 	End Sub
 
 	<Fact>

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.IO.Ports
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' Builds the real form as the program does, shows it (its Load runs) and drives it through its

@@ -4,7 +4,6 @@
 ' separated by commas, the n-th on port n; none when it is unset or empty. Each SPI batch is
 ' printed on standard output (slave-select mask and the bytes sent, in hex), and every byte clocked
 ' in reads &HFF (MISO idle high). A handle that is not open gives a negative code.
-Imports System.Collections.Generic
 
 Public Enum CheetahSpiPolarity
 	RisingFalling = 0

@@ -4,7 +4,6 @@
 ' A frame laid out as MTP write (2040-byte loader area, 8-byte header, image area of header byte 5
 ' times 1024 bytes) gets its checksum checked and the answer 92 when it is good, 91 when not; any
 ' other frame is ISD mode and gets no answer. It prints one line a frame on standard output.
-Imports System.IO
 
 Module Mcu
 	Private Const LOADER_SIZE As Integer = 2040

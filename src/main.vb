@@ -255,7 +255,7 @@ Friend Class main
 				writeBuf(0) = MTPSPI_COMMAND_READ_CFG_1
 				writeBuf(1) = 0
 				SPIRead(handle, writeBuf, 2, readBuf)
-			Loop While (readBuf(1) And -1) = 0
+			Loop While (readBuf(1) And MTP_BWRITE_DONE) = 0
 
 
 		End While
@@ -274,7 +274,7 @@ Friend Class main
 			writeBuf(0) = MTPSPI_COMMAND_READ_CFG_1
 			writeBuf(1) = 0
 			SPIRead(handle, writeBuf, 2, readBuf)
-		Loop While (readBuf(1) And -1) = 0
+		Loop While (readBuf(1) And MTP_BWRITE_DONE) = 0
 
 		RichTextBox1.AppendText(" Done" & vbCrLf)
 		RichTextBox1.AppendText("Writing EEPROM " & vbCrLf)
@@ -428,7 +428,7 @@ Friend Class main
 
 		RichTextBox1.AppendText("Read binary file:" & filename & vbCrLf)
 
-		Using binReader As BinaryReader = New BinaryReader(File.Open(filename, FileMode.Open))
+		Using binReader As BinaryReader = New BinaryReader(File.Open(filename, FileMode.Open, FileAccess.Read))
 			Dim pos As Integer = 0
 			Dim length As Integer = CType(binReader.BaseStream.Length, Integer)
 			data = binReader.ReadBytes(length)
@@ -489,7 +489,7 @@ Friend Class main
 	Private Sub read_binary()
 
 		RichTextBox1.AppendText("Read binary file:" & OpenFileDialog1.FileName & vbCrLf)
-		Using binReader As BinaryReader = New BinaryReader(File.Open(OpenFileDialog1.FileName, FileMode.Open))
+		Using binReader As BinaryReader = New BinaryReader(File.Open(OpenFileDialog1.FileName, FileMode.Open, FileAccess.Read))
 			Dim pos As Integer = 0
 			Dim length As Integer = CType(binReader.BaseStream.Length, Integer)
 
@@ -579,7 +579,7 @@ Friend Class main
 	Private Sub OpenFileDialog1_FileOk(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles OpenFileDialog1.FileOk
 		TextBox1.Text = OpenFileDialog1.FileName
 		RichTextBox1.AppendText(TextBox1.Text & " is selected." & vbCrLf)
-		Using binReader As BinaryReader = New BinaryReader(File.Open(OpenFileDialog1.FileName, FileMode.Open))
+		Using binReader As BinaryReader = New BinaryReader(File.Open(OpenFileDialog1.FileName, FileMode.Open, FileAccess.Read))
 			Dim length As Integer = CType(binReader.BaseStream.Length, Integer)
 
 			' The file is rounded up to one of four size classes, and gFileSize and the end
@@ -648,7 +648,7 @@ Friend Class main
 	''' Opens and closes its own adapter connection on port 0, powers the target only for this one
 	''' transfer, and selects with mask 2 rather than the mask 1 used by SPIRead and SPIWrite.
 	''' </summary>
-	Public Sub DongleWrite(ByRef handle As Integer, ByRef command As Byte(), ByVal commandSize As Byte, ByRef receiveArray As Byte())
+	Public Function DongleWrite(ByRef handle As Integer, ByRef command As Byte(), ByVal commandSize As Byte, ByRef receiveArray As Byte()) As Integer
 
 		Dim batchLen As Integer
 		Dim transferLen As Integer
@@ -662,7 +662,8 @@ Friend Class main
 			RichTextBox1.AppendText("Unable to open Cheetah on port " & cheetahPort & vbCrLf)
 
 			RichTextBox1.SelectionColor = Color.Black
-
+			DongleWrite = -2
+			Exit Function
 		End If
 
 		TotalPhase.CheetahApi.ch_spi_configure(spi_handle, 0, 0, 0, 0)
@@ -686,7 +687,7 @@ Friend Class main
 		' Close the device
 		'----------------------------------------------------
 		TotalPhase.CheetahApi.ch_close(spi_handle)
-	End Sub
+	End Function
 
 	''' <summary>
 	''' Queues the same transaction as SPIRead, so the two calls behave alike.
@@ -724,53 +725,59 @@ Friend Class main
 			Exit Sub
 		End If
 
-		If TypeComboBox.SelectedIndex = 0 Then
+		Try
+			If TypeComboBox.SelectedIndex = 0 Then
 
-			ProgramButton.Enabled = False 'prevent accidential click
-			' WriteByUart runs only if ComPortTextBox names a port that is present now. Otherwise
-			' nothing is sent and no message is shown. The work runs on the UI thread, so the form
-			' does not repaint until it returns.
-			If SerialPort.GetPortNames().Length > 0 Then
-				For Each port As String In My.Computer.Ports.SerialPortNames
-					If port = ComPortTextBox.Text Then
+				ProgramButton.Enabled = False 'prevent accidential click
+				' WriteByUart runs only if ComPortTextBox names a port that is present now. Otherwise
+				' nothing is sent and no message is shown. The work runs on the UI thread, so the form
+				' does not repaint until it returns.
+				If SerialPort.GetPortNames().Length > 0 Then
+					For Each port As String In My.Computer.Ports.SerialPortNames
+						If port = ComPortTextBox.Text Then
 
-						WriteByUart(0)
+							WriteByUart(0)
 
-					End If
-				Next port
+						End If
+					Next port
+				Else
+
+					ComPortTextBox.Text = "No COM"
+
+				End If
+
+
+			ElseIf TypeComboBox.SelectedIndex = 1 Then
+				ProgramButton.Enabled = False 'prevent accidential click
+
+				If SerialPort.GetPortNames().Length > 0 Then
+					For Each port As String In My.Computer.Ports.SerialPortNames
+						If port = ComPortTextBox.Text Then
+
+							WriteByUart(1)
+						End If
+
+					Next port
+				Else
+					ComPortTextBox.Text = "No COM"
+				End If
+
 			Else
-
-				ComPortTextBox.Text = "No COM"
-
+				Dongle_Code.Visible = True
+				ProgramButton.Enabled = False
+				Dim name As String = Me.OpenFileDialog1.FileName
+				Dim bitrate As Long = 1000
+				Dim cheetahPort As Short = 0
+				Dim result1 As Integer = sendFileBySPI(name, bitrate, cheetahPort)
+				Me.OpenFileDialog1.FileName = name
+				result = result1
 			End If
-
-
-		ElseIf TypeComboBox.SelectedIndex = 1 Then
-			ProgramButton.Enabled = False 'prevent accidential click
-
-			If SerialPort.GetPortNames().Length > 0 Then
-				For Each port As String In My.Computer.Ports.SerialPortNames
-					If port = ComPortTextBox.Text Then
-
-						WriteByUart(1)
-					End If
-
-				Next port
-			Else
-				ComPortTextBox.Text = "No COM"
-			End If
-
-		Else
-			Dongle_Code.Visible = True
-			ProgramButton.Enabled = False
-			Dim name As String = Me.OpenFileDialog1.FileName
-			Dim bitrate As Long = 1000
-			Dim cheetahPort As Short = 0
-			Dim result1 As Integer = sendFileBySPI(name, bitrate, cheetahPort)
-			Me.OpenFileDialog1.FileName = name
-			result = result1
-		End If
-		ProgramButton.Enabled = True
+		Finally
+			' An exception from WriteByUart would leave the port open and the button disabled, so
+			' both are put back here on every outcome.
+			mySerialPort.Close()
+			ProgramButton.Enabled = True
+		End Try
 	End Sub
 
 	Private Sub TypeComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TypeComboBox.SelectedIndexChanged
@@ -892,7 +899,7 @@ Friend Class main
 					fileSizeIndex = 0
 					lengthOffset = UARTSTART.Length
 
-					Using binReader As BinaryReader = New BinaryReader(File.Open(OpenFileDialog1.FileName, FileMode.Open))
+					Using binReader As BinaryReader = New BinaryReader(File.Open(OpenFileDialog1.FileName, FileMode.Open, FileAccess.Read))
 
 						datalength = CType(binReader.BaseStream.Length, Integer)
 						RichTextBox1.AppendText("File Length = " & datalength & vbCrLf)
@@ -1118,7 +1125,7 @@ Friend Class main
 			writeBuf(i) = Convert.ToByte(Dongle_Code.Text.Substring(i * 2, 2), 16)
 		Next
 
-		DongleWrite(CInt(Me.Handle), writeBuf, 8, readBuf)
+		If DongleWrite(CInt(Me.Handle), writeBuf, 8, readBuf) <> 0 Then Exit Sub
 		Dongle_Code.Visible = True
 		RichTextBox1.AppendText("Send donggle code to device..." & vbCrLf)
 	End Sub

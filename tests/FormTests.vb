@@ -21,14 +21,16 @@ Public Class FormTests
 		form.Dispose()
 	End Sub
 
-	' A file of the given size, chosen as the Browse dialog's OK does it.
-	Private Function ChooseFile(ByVal length As Integer) As String
+	' A file of the given size, chosen as the Browse dialog's OK does it. A locked file is made
+	' immutable, so that not even root may write it.
+	Private Function ChooseFile(ByVal length As Integer, Optional ByVal locked As Boolean = False) As String
 		Dim path As String = System.IO.Path.GetTempFileName()
 		Dim data(length - 1) As Byte
 		For i As Integer = 0 To length - 1
 			data(i) = CByte(i Mod 256)
 		Next
 		File.WriteAllBytes(path, data)
+		If locked Then Process.Start("chattr", "+i " & path).WaitForExit()
 		form.OpenFileDialog1.FileName = path
 		GetType(FileDialog).GetMethod("OnFileOk", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form.OpenFileDialog1, New Object() {New ComponentModel.CancelEventArgs})
 		Return path
@@ -123,8 +125,13 @@ Public Class FormTests
 	<Fact>
 	Public Sub UartMtpWriteIsProgrammed()
 		form.ComPortTextBox.Text = Environment.GetEnvironmentVariable("UART_PORT")
-		ChooseFile(5000)
+		' A file gone since it was chosen fails after the port has opened; the next run still
+		' programs, and a read-only image is read.
+		File.Delete(ChooseFile(100))
+		Assert.Throws(Of FileNotFoundException)(Sub() form.ProgramButton.PerformClick())
+		Dim path As String = ChooseFile(5000, True)
 		form.ProgramButton.PerformClick()
+		Process.Start("chattr", "-i " & path).WaitForExit()
 		Assert.Contains("Program Done", form.RichTextBox1.Text)
 		Assert.True(McuSaid("MTP write: image 5000 bytes, start address 0, answer 92"))
 	End Sub

@@ -1092,7 +1092,7 @@ Friend Class main
 
 	End Sub
 
-	Private Sub TextBox2_TextChanged_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Dongle_Code.TextChanged
+	Private Sub Dongle_Code_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Dongle_Code.TextChanged
 
 	End Sub
 
@@ -1113,7 +1113,7 @@ Friend Class main
 
 	End Sub
 
-	Private Sub Button2_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Dongle_Button.Click
+	Private Sub Dongle_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Dongle_Button.Click
 		Dim writeBuf(8) As Byte
 		Dim readBuf(8) As Byte
 		Dim i As Integer = 0

@@ -536,17 +536,17 @@ Friend Class main
 	End Sub
 
 	Private Sub main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-		Dim noComFlag As Boolean = False
+		Dim comPortFound As Boolean = False
 		Dim portNames(5) As String
 		ProgramButton.BackColor = Color.LightGreen
 
 		For Each port As String In My.Computer.Ports.SerialPortNames
 			RichTextBox1.AppendText("COM Port Available : " & port & vbCrLf)
-			noComFlag = True
+			comPortFound = True
 		Next port
 
 
-		If Not noComFlag Then
+		If Not comPortFound Then
 			RichTextBox1.SelectionColor = Color.Red
 			RichTextBox1.AppendText("No COM port available" & vbCrLf)
 			RichTextBox1.SelectionColor = Color.Black
@@ -1165,17 +1165,17 @@ Friend Class main
 
 	Private Sub Check_Port(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
 
-		Dim noComFlag As Boolean = False
+		Dim comPortFound As Boolean = False
 		Dim portNames(5) As String
 
 
 		For Each port As String In My.Computer.Ports.SerialPortNames
 			RichTextBox1.AppendText("COM Port Available : " & port & vbCrLf)
-			noComFlag = True
+			comPortFound = True
 		Next port
 
 
-		If Not noComFlag Then
+		If Not comPortFound Then
 			RichTextBox1.SelectionColor = Color.Red
 			RichTextBox1.AppendText("No COM port available" & vbCrLf)
 			RichTextBox1.SelectionColor = Color.Black

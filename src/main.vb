@@ -187,12 +187,12 @@ Friend Class main
 		Dim writeBuf1(4) As Byte
 		Dim Count As Integer = 0
 		Dim datalen As Integer = 0
-		Dim realdatalen As Integer
-		Dim dont_care As Long = 0
+		Dim dwordAddr As Integer
+		Dim sum As Long = 0
 		' Four bytes per dword. Convert.ToInt32 throws OverflowException if dwsize * 4 exceeds
 		' Int32.MaxValue.
 		Dim n As Integer = Convert.ToInt32(dwsize * 4)
-		realdatalen = addr
+		dwordAddr = addr
 		writeBuf(0) = MTPSPI_COMMAND_WRITE_CFG_2
 		writeBuf(1) = 81
 		SPIWrite(handle, writeBuf, 2, readBuf)
@@ -203,20 +203,20 @@ Friend Class main
 		writeBuf(1) = 83
 		SPIWrite(handle, writeBuf, 2, readBuf)
 
-		dont_care = 0
+		sum = 0
 		datalen = 0
-		' Each pass sends one dword at dword address realdatalen, high byte first, starting from
+		' Each pass sends one dword at dword address dwordAddr, high byte first, starting from
 		' addr. Image bytes go into frame slots 6, 5, 4, 3 in that order, so data(k) is sent last
 		' in its frame. A final partial dword is padded with zeros. Every byte sent is added to
-		' dont_care for the checksum.
+		' sum for the checksum.
 		While (datalen < n)
 
 			writeBuf(0) = MTPSPI_COMMAND_WRITE_DWORD
-			writeBuf(1) = ((realdatalen >> 8) And &HFF)
-			writeBuf(2) = (realdatalen And &HFF)
+			writeBuf(1) = ((dwordAddr >> 8) And &HFF)
+			writeBuf(2) = (dwordAddr And &HFF)
 
 			writeBuf(6) = data(datalen)
-			dont_care = dont_care + CUInt(writeBuf(6))
+			sum = sum + writeBuf(6)
 			datalen = datalen + 1
 			If datalen >= n Then
 				writeBuf(5) = 0
@@ -224,20 +224,20 @@ Friend Class main
 				writeBuf(3) = 0
 			Else
 				writeBuf(5) = data(datalen)
-				dont_care = dont_care + CUInt(writeBuf(5))
+				sum = sum + writeBuf(5)
 				datalen = datalen + 1
 				If datalen >= n Then
 					writeBuf(4) = 0
 					writeBuf(3) = 0
 				Else
 					writeBuf(4) = data(datalen)
-					dont_care = dont_care + CUInt(writeBuf(4))
+					sum = sum + writeBuf(4)
 					datalen = datalen + 1
 					If datalen >= n Then
 						writeBuf(3) = 0
 					Else
 						writeBuf(3) = data(datalen)
-						dont_care = dont_care + CUInt(writeBuf(3))
+						sum = sum + writeBuf(3)
 						datalen = datalen + 1
 					End If
 				End If
@@ -249,7 +249,7 @@ Friend Class main
 			SPIWrite(handle, writeBuf, 7, readBuf)
 			' The address advances by one per dword, not per byte, so 8192 dwords from addr 0 end
 			' at 0x1FFF.
-			realdatalen = realdatalen + 1
+			dwordAddr = dwordAddr + 1
 
 			Do
 				writeBuf(0) = MTPSPI_COMMAND_READ_CFG_1
@@ -294,11 +294,11 @@ Friend Class main
 		writeBuf1(2) = 0
 		writeBuf1(3) = 0
 		writeToEEPROMSpi(handle, writeBuf1, 3)
-		RichTextBox1.AppendText("checksum : " & ((((dont_care And &HFF) Xor &HFF) + 1) And &HFF) & vbCrLf)
+		RichTextBox1.AppendText("checksum : " & ((((sum And &HFF) Xor &HFF) + 1) And &HFF) & vbCrLf)
 		' This is the two's complement of the byte sum's low byte, so (sum + checksum) And &HFF =
 		' 0. For example, a low byte of 0x34 gives 0xCB + 1 = 0xCC. When the low byte is 0 the
 		' value before masking is 256, so the log line and the stored byte are both masked to 0.
-		writeBuf1(0) = (((dont_care And &HFFS) Xor &HFFS) + 1) And &HFF
+		writeBuf1(0) = (((sum And &HFF) Xor &HFF) + 1) And &HFF
 		writeBuf1(1) = 0
 		writeBuf1(2) = 0
 		writeBuf1(3) = 0

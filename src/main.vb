@@ -768,9 +768,8 @@ Friend Class main
 				Dim name As String = Me.OpenFileDialog1.FileName
 				Dim bitrate As Long = 1000
 				Dim cheetahPort As Short = 0
-				Dim result1 As Integer = sendFileBySPI(name, bitrate, cheetahPort)
+				result = sendFileBySPI(name, bitrate, cheetahPort)
 				Me.OpenFileDialog1.FileName = name
-				result = result1
 			End If
 		Finally
 			' An exception from WriteByUart would leave the port open and the button disabled, so
@@ -862,13 +861,11 @@ Friend Class main
 		Dim UARTSTART(10) As Byte
 		Dim UARTEND(10) As Byte
 		Dim totalLength As Integer
-		Dim readBuf(7) As Byte
+		Dim header(7) As Byte
 		Dim LoaderArray As Byte()
 		Dim FileDataArray As Byte()
 
 
-		Dim temp As String
-		Dim tempByteArray() As Byte
 		Dim datalength As Integer
 		Dim blockSend As Integer
 		Dim textLength As Integer
@@ -885,12 +882,8 @@ Friend Class main
 
 		If result = 1 Then
 
-			temp = "UARTSTART_"
-			tempByteArray = System.Text.Encoding.ASCII.GetBytes(temp)
-			tempByteArray.CopyTo(UARTSTART, 0)
-			temp = "UARTEND___"
-			tempByteArray = System.Text.Encoding.ASCII.GetBytes(temp)
-			tempByteArray.CopyTo(UARTEND, 0)
+			System.Text.Encoding.ASCII.GetBytes("UARTSTART_").CopyTo(UARTSTART, 0)
+			System.Text.Encoding.ASCII.GetBytes("UARTEND___").CopyTo(UARTEND, 0)
 
 
 			Using loaderStream As MemoryStream = New MemoryStream(My.Resources.loader)
@@ -943,16 +936,16 @@ Friend Class main
 							' gives 24, 8192 gives 32). Byte 6 is the checksum and byte 7 is 0.
 							' The start address must be 0 to 65535, or CByte throws
 							' OverflowException.
-							readBuf(0) = CByte(CInt(StartAddrTextBox.Text) And &HFF)
-							readBuf(1) = CByte(CInt(StartAddrTextBox.Text) >> 8)
-							readBuf(2) = CByte((binReader.BaseStream.Length + 10240) And &HFF)
-							readBuf(3) = CByte((binReader.BaseStream.Length + 10240) >> 8)
-							readBuf(5) = CByte(fileSizeIndex >> 8)
-							readBuf(6) = CByte(sum And &HFF)
-							readBuf(7) = 0
+							header(0) = CByte(CInt(StartAddrTextBox.Text) And &HFF)
+							header(1) = CByte(CInt(StartAddrTextBox.Text) >> 8)
+							header(2) = CByte((binReader.BaseStream.Length + 10240) And &HFF)
+							header(3) = CByte((binReader.BaseStream.Length + 10240) >> 8)
+							header(5) = CByte(fileSizeIndex >> 8)
+							header(6) = CByte(sum And &HFF)
+							header(7) = 0
 							lengthOffset = UARTSTART.Length
-							Array.Resize(UARTSTART, UARTSTART.Length + readBuf.Length)
-							readBuf.CopyTo(UARTSTART, lengthOffset)
+							Array.Resize(UARTSTART, UARTSTART.Length + header.Length)
+							header.CopyTo(UARTSTART, lengthOffset)
 							lengthOffset = UARTSTART.Length
 							Array.Resize(UARTSTART, UARTSTART.Length + fileSizeIndex * 4)
 							FileDataArray.CopyTo(UARTSTART, lengthOffset)
@@ -997,8 +990,7 @@ Friend Class main
 				If TypeComboBox.SelectedIndex = 0 Then
 					Try
 						mySerialPort.ReadTimeout = 1000
-						Dim returnValue As Byte = CByte(mySerialPort.ReadByte())
-						returnCode = CByte(returnCode & returnValue & vbCrLf)
+						returnCode = CByte(mySerialPort.ReadByte())
 					Catch ex As TimeoutException
 						RichTextBox1.SelectionColor = Color.Red
 						RichTextBox1.AppendText("** Serial port read timed out **" & vbCrLf)

@@ -324,7 +324,6 @@ Friend Class main
 	Friend Function readFromEEPROMSpi(ByRef handle As Integer, ByVal data() As Byte, ByVal addr As Integer) As Integer
 		Dim writeBuf(9) As Byte
 		Dim readBuf(9) As Byte
-		Dim i As Integer = 0
 
 		writeBuf(0) = MTPSPI_COMMAND_WRITE_CFG_2
 		writeBuf(1) = 85
@@ -368,7 +367,6 @@ Friend Class main
 	Friend Function writeToEEPROMSpi(ByRef handle As Integer, ByVal data() As Byte, ByVal addr As Integer) As Integer
 		Dim writeBuf(7) As Byte
 		Dim readBuf(7) As Byte
-		Dim i As Integer = 0
 
 		writeBuf(0) = MTPSPI_COMMAND_WRITE_CFG_1
 		writeBuf(1) = MTP_EEPROM_ACCESS Or MTP_ENABLE
@@ -402,10 +400,8 @@ Friend Class main
 	End Function
 
 	Public Function sendFileBySPI(ByRef filename As String, ByRef bitrate As Long, ByRef addr As Short) As Integer
-		Dim writeBuf(0) As Byte
 		Dim val As Integer = 0
 		Dim data() As Byte
-		Dim timeLen As Short
 		Dim result As Short = 0
 		If gFileSize = 0 Then
 			RichTextBox1.SelectionColor = Color.Red
@@ -424,12 +420,10 @@ Friend Class main
 		bitrate = 1000
 		Dim cheetahPort2 As Integer = 0
 		Dim CPOL As Byte = 0
-		timeLen = &H40S
 
 		RichTextBox1.AppendText("Read binary file:" & filename & vbCrLf)
 
 		Using binReader As BinaryReader = New BinaryReader(File.Open(filename, FileMode.Open, FileAccess.Read))
-			Dim pos As Integer = 0
 			Dim length As Integer = CType(binReader.BaseStream.Length, Integer)
 			data = binReader.ReadBytes(length)
 
@@ -712,7 +706,6 @@ Friend Class main
 
 	Private Sub ProgramButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProgramButton.Click
 		Dim result As Integer = 0
-		Dim programName As Boolean = False
 
 
 		If gFileSize = 0 Then
@@ -874,11 +867,6 @@ Friend Class main
 		Dim fileSizeIndex As Integer
 		Dim sum As Integer
 		Dim returnCode As Byte
-		Dim readArray(4095) As Byte
-		Dim n As Integer
-		For n = 0 To 4095
-			readArray(n) = n And &HFF
-		Next
 
 		If result = 1 Then
 
@@ -1025,14 +1013,11 @@ Friend Class main
 	End Sub
 
 	Public Function readFileBySPI(ByRef filename As String, ByRef bitrate As Long, ByRef addr As Short) As Integer
-		Dim writeBuf(0) As Byte
 		Dim result As Short = 0
 		Dim val As Integer = 0
-		Dim timeLen As Short
 
 		Dim cheetahPort2 As Integer = 0
 		Dim CPOL As Byte = 0
-		timeLen = &H40S
 
 		val = TotalPhase.CheetahApi.ch_open(cheetahPort2)
 		If val <= 0 Then

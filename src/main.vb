@@ -400,7 +400,7 @@ Friend Class main
 	End Function
 
 	Public Function sendFileBySPI(ByRef filename As String, ByRef bitrate As Long, ByRef addr As Short) As Integer
-		Dim val As Integer = 0
+		Dim handle As Integer = 0
 		Dim data() As Byte
 		Dim result As Short = 0
 		If gFileSize = 0 Then
@@ -418,7 +418,7 @@ Friend Class main
 		' The caller's bitrate is replaced with 1000. On return, the ByRef argument holds the rate
 		' that ch_spi_bitrate actually set.
 		bitrate = 1000
-		Dim cheetahPort2 As Integer = 0
+		Dim cheetahPort As Integer = 0
 		Dim CPOL As Byte = 0
 
 		RichTextBox1.AppendText("Read binary file:" & filename & vbCrLf)
@@ -433,38 +433,38 @@ Friend Class main
 		' that length are dropped.
 		ReDim Preserve data(gFileSize - 1)
 
-		val = TotalPhase.CheetahApi.ch_open(cheetahPort2)
-		If val <= 0 Then
+		handle = TotalPhase.CheetahApi.ch_open(cheetahPort)
+		If handle <= 0 Then
 			RichTextBox1.SelectionColor = Color.Red
-			RichTextBox1.AppendText("Unable to open Cheetah on port " & cheetahPort2 & vbCrLf)
-			RichTextBox1.AppendText("Error code = " & val & vbCrLf)
+			RichTextBox1.AppendText("Unable to open Cheetah on port " & cheetahPort & vbCrLf)
+			RichTextBox1.AppendText("Error code = " & handle & vbCrLf)
 			RichTextBox1.SelectionColor = Color.Black
 			sendFileBySPI = -2
 			Exit Function
 		End If
 
-		RichTextBox1.AppendText("Opened Cheetah device on port " & cheetahPort2 & vbCrLf)
+		RichTextBox1.AppendText("Opened Cheetah device on port " & cheetahPort & vbCrLf)
 		RichTextBox1.AppendText("SpiConfig " & bitrate & vbCrLf)
 
 		' With CPOL 0, both polarity (CPOL / 2) and phase (CPOL And 1) are 0, which is SPI mode 0.
-		TotalPhase.CheetahApi.ch_spi_configure(val, CType(CPOL / &H2, TotalPhase.CheetahSpiPolarity), CType((CPOL And &H1), TotalPhase.CheetahSpiPhase), 0, 0)
+		TotalPhase.CheetahApi.ch_spi_configure(handle, CType(CPOL / &H2, TotalPhase.CheetahSpiPolarity), CType((CPOL And &H1), TotalPhase.CheetahSpiPhase), 0, 0)
 		RichTextBox1.AppendText("SPI configuration set to mode " & CPOL & ", MSB shift, SS[2:0] active low" & vbCrLf)
 
 		' The target gets 100 ms after power-up before the bitrate is set and commands are sent.
-		TotalPhase.CheetahApi.ch_target_power(val, 1)
+		TotalPhase.CheetahApi.ch_target_power(handle, 1)
 		TotalPhase.CheetahApi.ch_sleep_ms(100)
-		bitrate = TotalPhase.CheetahApi.ch_spi_bitrate(val, CType(bitrate, Integer))
+		bitrate = TotalPhase.CheetahApi.ch_spi_bitrate(handle, CType(bitrate, Integer))
 		Console.WriteLine("Bitrate set to " & bitrate & " kHz")
 
-		result = writeToMTPSpi(val, data, gFileSize \ 4, addr)
+		result = writeToMTPSpi(handle, data, gFileSize \ 4, addr)
 
 		' Power is removed and the adapter closed before result is checked, so the device is
 		' released on both outcomes.
-		TotalPhase.CheetahApi.ch_target_power(val, 0)
+		TotalPhase.CheetahApi.ch_target_power(handle, 0)
 
 		' Close the device
 		'----------------------------------------------------
-		TotalPhase.CheetahApi.ch_close(val)
+		TotalPhase.CheetahApi.ch_close(handle)
 
 		If result <> 0 Then
 
@@ -1014,44 +1014,44 @@ Friend Class main
 
 	Public Function readFileBySPI(ByRef filename As String, ByRef bitrate As Long, ByRef addr As Short) As Integer
 		Dim result As Short = 0
-		Dim val As Integer = 0
+		Dim handle As Integer = 0
 
-		Dim cheetahPort2 As Integer = 0
+		Dim cheetahPort As Integer = 0
 		Dim CPOL As Byte = 0
 
-		val = TotalPhase.CheetahApi.ch_open(cheetahPort2)
-		If val <= 0 Then
+		handle = TotalPhase.CheetahApi.ch_open(cheetahPort)
+		If handle <= 0 Then
 			RichTextBox1.SelectionColor = Color.Red
-			RichTextBox1.AppendText("Unable to open Cheetah on port " & cheetahPort2 & vbCrLf)
-			RichTextBox1.AppendText("Error code = " & val & vbCrLf)
+			RichTextBox1.AppendText("Unable to open Cheetah on port " & cheetahPort & vbCrLf)
+			RichTextBox1.AppendText("Error code = " & handle & vbCrLf)
 			RichTextBox1.SelectionColor = Color.Black
 			readFileBySPI = -2
 			Exit Function
 		End If
 
-		RichTextBox1.AppendText("Opened Cheetah device on port " & cheetahPort2 & vbCrLf)
+		RichTextBox1.AppendText("Opened Cheetah device on port " & cheetahPort & vbCrLf)
 		RichTextBox1.AppendText("SpiConfig " & bitrate & vbCrLf)
 
-		TotalPhase.CheetahApi.ch_spi_configure(val, CType(CPOL / &H2, TotalPhase.CheetahSpiPolarity), CType((CPOL And &H1), TotalPhase.CheetahSpiPhase), 0, 0)
+		TotalPhase.CheetahApi.ch_spi_configure(handle, CType(CPOL / &H2, TotalPhase.CheetahSpiPolarity), CType((CPOL And &H1), TotalPhase.CheetahSpiPhase), 0, 0)
 		RichTextBox1.AppendText("SPI configuration set to mode " & CPOL & ", MSB shift, SS[2:0] active low" & vbCrLf)
 
-		TotalPhase.CheetahApi.ch_target_power(val, 1)
+		TotalPhase.CheetahApi.ch_target_power(handle, 1)
 		TotalPhase.CheetahApi.ch_sleep_ms(100)
-		bitrate = TotalPhase.CheetahApi.ch_spi_bitrate(val, CType(bitrate, Integer))
+		bitrate = TotalPhase.CheetahApi.ch_spi_bitrate(handle, CType(bitrate, Integer))
 		Console.WriteLine("Bitrate set to " & bitrate & " kHz")
 
 
 		' &H800 = 2048 dwords from dword 0. Unlike sendFileBySPI, the caller's bitrate is used as
 		' given.
-		result = readFromMTPSpi(val, 0, &H800)
+		result = readFromMTPSpi(handle, 0, &H800)
 
 
-		TotalPhase.CheetahApi.ch_target_power(val, 0)
+		TotalPhase.CheetahApi.ch_target_power(handle, 0)
 
 
 		' Close the device
 		'----------------------------------------------------
-		TotalPhase.CheetahApi.ch_close(val)
+		TotalPhase.CheetahApi.ch_close(handle)
 
 		readFileBySPI = result
 

@@ -143,7 +143,7 @@ Friend Class main
 		SPIRead(handle, writeBuf, 2, readBuf)
 
 		writeBuf(0) = MTPSPI_COMMAND_WRITE_CFG_1
-		writeBuf(1) = 1
+		writeBuf(1) = MTP_ENABLE
 		SPIWrite(handle, writeBuf, 2, readBuf)
 		writeBuf(0) = MTPSPI_COMMAND_READ_CFG_1
 		writeBuf(1) = 0
@@ -197,7 +197,7 @@ Friend Class main
 		writeBuf(1) = 81
 		SPIWrite(handle, writeBuf, 2, readBuf)
 		writeBuf(0) = MTPSPI_COMMAND_WRITE_CFG_1
-		writeBuf(1) = 1
+		writeBuf(1) = MTP_ENABLE
 		SPIWrite(handle, writeBuf, 2, readBuf)
 		writeBuf(0) = MTPSPI_COMMAND_WRITE_CFG_2
 		writeBuf(1) = 83
@@ -357,7 +357,7 @@ Friend Class main
 		Loop Until (readBuf(1) And (MTP_PROGRAM_DONE Or MTP_ENABLE)) = (MTP_PROGRAM_DONE Or MTP_ENABLE)
 
 		writeBuf(0) = MTPSPI_COMMAND_WRITE_CFG_1
-		writeBuf(1) = 1
+		writeBuf(1) = MTP_ENABLE
 		SPIWrite(handle, writeBuf, 2, readBuf)
 
 		readFromEEPROMSpi = 0 ' default is good result
@@ -390,10 +390,10 @@ Friend Class main
 			SPIWrite(handle, writeBuf, 2, readBuf)
 		Loop Until (readBuf(1) And MTP_BWRITE_DONE) = MTP_BWRITE_DONE
 
-		' Writing 1 leaves only MTP_ENABLE set, clearing the MTP_EEPROM_ACCESS bit set at the
+		' Writing MTP_ENABLE alone clears the MTP_EEPROM_ACCESS bit set at the
 		' start.
 		writeBuf(0) = MTPSPI_COMMAND_WRITE_CFG_1
-		writeBuf(1) = 1
+		writeBuf(1) = MTP_ENABLE
 		SPIWrite(handle, writeBuf, 2, readBuf)
 
 		writeToEEPROMSpi = 0 ' default is good result
